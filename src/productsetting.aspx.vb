@@ -41,6 +41,9 @@ Partial Public Class Inventory_ProductSetting
             getProductGroup()
             getProductDept(CInt(ddlProductGroup.SelectedValue))
             getProduct(CInt(ddlProductDept.SelectedValue))
+        ElseIf Request.Form("__EVENTTARGET") = "" Then
+            ' The plain select ddlDisplay posts with no server event, so the chosen page is built here.
+            getProduct(CInt(ddlProductDept.SelectedValue))
         End If
 
     End Sub

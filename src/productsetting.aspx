@@ -18,5 +18,11 @@
         </div>
         <div id="responseText" runat="server"></div>
     </form>
+    <script type="text/javascript">
+        document.getElementById('chks_11').onclick = function () {
+            var boxes = document.getElementsByClassName('chks_12');
+            for (var i = 0; i < boxes.length; i++) boxes[i].checked = this.checked;
+        };
+    </script>
 </body>
 </html>

@@ -13,7 +13,8 @@ mariadb pos < db/schema.sql
 dotnet build src/App.vbproj -nologo -v q
 pkill -f fastcgi-mono-server4 && while pgrep -f fastcgi-mono-server4 >/dev/null; do sleep 1; done
 nohup fastcgi-mono-server4 /applications=/:"$PWD/src/" /socket=tcp:127.0.0.1:9000 >/tmp/productsetting-mono.log 2>&1 &
-nginx -p "$PWD/" -c nginx.conf -s reload 2>/dev/null || nginx -p "$PWD/" -c nginx.conf
+nginx -p "$PWD/" -c nginx.conf -s stop 2>/dev/null && while [ -f /tmp/productsetting-nginx.pid ]; do sleep 1; done
+nginx -p "$PWD/" -c nginx.conf
 for i in $(seq 60); do
     curl -sf -o /dev/null http://127.0.0.1:8080/productsetting.aspx && exit 0
     sleep 2

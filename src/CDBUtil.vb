@@ -18,8 +18,9 @@ Namespace POSMySQL.POSControl
             Return dtResult
         End Function
 
-        Public Sub sqlExecute(ByVal strSQL As String, ByVal objCnn As MySqlConnection)
+        Public Sub sqlExecute(ByVal strSQL As String, ByVal objCnn As MySqlConnection, ByVal ParamArray objParams As MySqlParameter())
             Dim objCmd As New MySqlCommand(strSQL, objCnn)
+            objCmd.Parameters.AddRange(objParams)
             objCnn.Open()
             Try
                 objCmd.ExecuteNonQuery()

@@ -56,9 +56,9 @@ Partial Public Class Inventory_ProductSetting
         Dim strSQL As New StringBuilder
         selectstring = Request.Form("chk")
         If selectstring <> "" Then
-            ' The department's rows are deleted first in the same command, so the posted ticks
-            ' become the department's complete list, including products on other pages.
-            strSQL.Append("DELETE FROM Zenvovex_ProductSetting WHERE productdeptid=" & CInt(ddlProductDept.SelectedValue) & ";")
+            ' The rows of the products on the shown page (posted as "shown") are deleted first in
+            ' the same command, so the posted ticks become that page's list and other pages keep theirs.
+            strSQL.Append("DELETE FROM Zenvovex_ProductSetting WHERE productdeptid=" & CInt(ddlProductDept.SelectedValue) & " AND FIND_IN_SET(productid,@shown);")
             str = selectstring.Split(",")
             For i As Integer = 0 To str.Length - 1
                 temp = str(i).Split("|")
@@ -73,13 +73,13 @@ Partial Public Class Inventory_ProductSetting
 
             Next
             If strSQL.ToString() <> "" Then
-                objDB.sqlExecute(strSQL.ToString, objCnn)
+                objDB.sqlExecute(strSQL.ToString, objCnn, New MySqlParameter("@shown", Request.Form("shown")))
             End If
         Else
-            ' With nothing ticked only the delete runs, which clears the department.
-            strSQL.Append("DELETE FROM Zenvovex_ProductSetting WHERE productdeptid=" & CInt(ddlProductDept.SelectedValue) & ";")
+            ' With nothing ticked only the delete runs, which clears the shown page.
+            strSQL.Append("DELETE FROM Zenvovex_ProductSetting WHERE productdeptid=" & CInt(ddlProductDept.SelectedValue) & " AND FIND_IN_SET(productid,@shown);")
             If strSQL.ToString() <> "" Then
-                objDB.sqlExecute(strSQL.ToString, objCnn)
+                objDB.sqlExecute(strSQL.ToString, objCnn, New MySqlParameter("@shown", Request.Form("shown")))
             End If
         End If
     End Sub
@@ -168,8 +168,8 @@ Partial Public Class Inventory_ProductSetting
                     strch = ""
                 End If
                 ' The name "chk" and the value "deptid|productid" are the format insertProduct
-                ' parses, so change both together.
-                strBuild.Append("<td s style=""text-align:center""><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & dtResult.Rows(i)("productdeptid") & "|" & dtResult.Rows(i)("productid") & """ " & strch & "></td>")
+                ' parses, so change both together; "shown" tells it which products this page holds.
+                strBuild.Append("<td s style=""text-align:center""><input type=""hidden"" name=""shown"" value=""" & dtResult.Rows(i)("productid") & """><input type=""checkbox"" id=""cb" & i & """ class=""chks_12"" name=""chk"" value=""" & dtResult.Rows(i)("productdeptid") & "|" & dtResult.Rows(i)("productid") & """ " & strch & "></td>")
                 strBuild.Append("<td>" & HttpUtility.HtmlEncode(Convert.ToString(dtResult.Rows(i)("ProductCode"))) & "</td>")
                 strBuild.Append("<td>" & HttpUtility.HtmlEncode(Convert.ToString(dtResult.Rows(i)("ProductName"))) & "</td>")
 

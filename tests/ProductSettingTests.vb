@@ -67,6 +67,9 @@ Public Class ProductSettingTests
         Dim html = postBack(getPage(), "", "ddlProductGroup=4", "ddlProductDept=41", "ddlDisplay=2")
         Assert.Equal(500, getRows(html).Length)
         Assert.StartsWith("41|501 ", getRows(html)(0))
+        ' Saving on page 2 replaces that page's settings alone: 412, ticked on page 1, stays.
+        html = postBack(html, "", "ddlProductGroup=4", "ddlProductDept=41", "ddlDisplay=2", "chk=41|501", "btnSaveProduct=บันทึก")
+        Assert.Equal({"41:412", "41:501", "42:421"}, getSettings())
         html = postBack(html, "", "ddlProductGroup=4", "ddlProductDept=41", "ddlDisplay=9")
         Assert.Equal(201, getRows(html).Length)
         Assert.StartsWith("41|1001 ", getRows(html)(0))
@@ -79,10 +82,10 @@ Public Class ProductSettingTests
         Return objClient.GetStringAsync(PageUrl).Result
     End Function
 
-    ' Posts the page's hidden fields with the given target and "name=value" fields, as the browser's form does.
+    ' Posts the page's hidden fields, the table's among them, with the given target and "name=value" fields, as the browser's form does.
     Private Shared Function postBack(ByVal html As String, ByVal eventTarget As String, ParamArray fields As String()) As String
         Dim formData As New List(Of KeyValuePair(Of String, String))
-        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
+        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(\w+)""[^>]*? value=""([^""]*)""")
             If m.Groups(1).Value <> "__EVENTTARGET" Then formData.Add(New KeyValuePair(Of String, String)(m.Groups(1).Value, m.Groups(2).Value))
         Next
         formData.Add(New KeyValuePair(Of String, String)("__EVENTTARGET", eventTarget))

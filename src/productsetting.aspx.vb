@@ -91,23 +91,23 @@ Partial Public Class Inventory_ProductSetting
     Public Sub getProduct(ByVal productDeptId As Integer)
         Dim strSQL As String = ""
         Dim dtResult As New DataTable()
-        Dim ddlResult As New DataTable()
+        Dim dtSetting As New DataTable()
         strSQL = "SELECT productdeptid,productid, productcode ,productname FROM products WHERE deleted=0 AND productdeptid=" & productDeptId
         dtResult = objDB.List(strSQL, objCnn)
         strSQL = "SELECT * FROM Zenvovex_ProductSetting"
-        ddlResult = objDB.List(strSQL, objCnn)
+        dtSetting = objDB.List(strSQL, objCnn)
 
-        Dim displayText As String = ""
-        Dim displayRow As Int32
+        Dim strFilter As String = ""
+        Dim displayPage As Int32
 
         ' ddlDisplay is a plain HTML select, not a server control, so its page number is read from
         ' the posted form. When none is posted, page 1 is shown.
         If IsNothing(Request.Form("ddlDisplay")) Then
-            displayRow = 1
+            displayPage = 1
         ElseIf IsNumeric(Request.Form("ddlDisplay")) Then
-            displayRow = CInt(Request.Form("ddlDisplay"))
+            displayPage = CInt(Request.Form("ddlDisplay"))
         ElseIf IsNumeric(Request.QueryString("ddlDisplay")) Then
-            displayRow = CInt(Request.QueryString("ddlDisplay"))
+            displayPage = CInt(Request.QueryString("ddlDisplay"))
         End If
 
         Dim Maxdisplay As Integer = 500 '*** จำนวนรายการที่แสดง
@@ -133,15 +133,15 @@ Partial Public Class Inventory_ProductSetting
             ' Pages is the page count at 500 rows each; for example, 1201 rows give 3 pages.
             Pages = Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(TotalRows / Maxdisplay))) 'แปลงเป็น int
             ' A requested page past the end shows the last page instead.
-            If displayRow > Pages Then
-                displayRow = Pages
+            If displayPage > Pages Then
+                displayPage = Pages
                 StartRows = (Pages - 1) * Convert.ToInt32(Maxdisplay)
             Else
-                StartRows = (displayRow - 1) * Convert.ToInt32(Maxdisplay) 'หน้าที่ต้องการ
+                StartRows = (displayPage - 1) * Convert.ToInt32(Maxdisplay) 'หน้าที่ต้องการ
             End If
             ' On the last page the loop stops at the final row, so with 1201 rows page 3 runs from
             ' row 1000 to row 1200.
-            If displayRow = Pages Then 'หน้าสุดท้าย
+            If displayPage = Pages Then 'หน้าสุดท้าย
                 EndRows = Convert.ToInt32(TotalRows) - 1
             Else
                 EndRows = StartRows + (Convert.ToInt32(Maxdisplay) - 1)
@@ -158,8 +158,8 @@ Partial Public Class Inventory_ProductSetting
 
                 Dim arrfind As DataRow()
                 Dim strch = ""
-                displayText = "productid=" & dtResult.Rows(i)("productid")
-                arrfind = ddlResult.Select(displayText)
+                strFilter = "productid=" & dtResult.Rows(i)("productid")
+                arrfind = dtSetting.Select(strFilter)
                 ' A product is ticked when any setting row has its productid, whatever department
                 ' that row carries.
                 If arrfind.GetUpperBound(0) >= 0 Then
@@ -184,7 +184,7 @@ Partial Public Class Inventory_ProductSetting
         strBuild.Append("<select name=""ddlDisplay"" id=""ddlDisplay"" style=""width:50px;"" onchange=""submit()"">")
         ' With no products Pages is 0, so the pager has no options.
         For i As Integer = 1 To Pages
-            If i = displayRow Then
+            If i = displayPage Then
                 strBuild.Append("<option value=""" & i & """ selected=""selected"">" & i & "</option>")
             Else
                 strBuild.Append("<option value=""" & i & """>" & i & "</option>")

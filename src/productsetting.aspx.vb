@@ -33,8 +33,6 @@ Partial Public Class Inventory_ProductSetting
         ' objCnn.
         objCnn = objDB.EstablishConnection
 
-        Dim strText As String = ""
-
         ' On first load each list is filled from the selection in the one above it, so the order
         ' group, department, products must stay.
         If Not IsPostBack Then
@@ -49,7 +47,6 @@ Partial Public Class Inventory_ProductSetting
     End Sub
 
     Public Sub insertProduct()
-        Dim Resp As String = ""
         Dim str As String()
         Dim temp As String()
         Dim selectstring = ""
@@ -115,7 +112,6 @@ Partial Public Class Inventory_ProductSetting
         Dim Pages As Integer = 0
         Dim StartRows As Integer = 0
         Dim EndRows As Integer = 0
-        Dim showName As String = ""
         Dim k As Integer = 0
         Dim strBuild As New StringBuilder
         strBuild.Append("<table class=""adminlist"" cellspacing""1"">")

@@ -127,20 +127,20 @@ Partial Public Class Inventory_ProductSetting
         If dtResult.Rows.Count > 0 Then
             TotalRows = dtResult.Rows.Count
             ' Pages is the page count at 500 rows each; for example, 1201 rows give 3 pages.
-            Pages = Convert.ToDouble(String.Format("{0:N}", Math.Ceiling(TotalRows / Maxdisplay))) 'แปลงเป็น int
+            Pages = CInt(Math.Ceiling(TotalRows / Maxdisplay)) 'แปลงเป็น int
             ' A requested page past the end shows the last page instead.
             If displayPage > Pages Then
                 displayPage = Pages
-                StartRows = (Pages - 1) * Convert.ToInt32(Maxdisplay)
+                StartRows = (Pages - 1) * Maxdisplay
             Else
-                StartRows = (displayPage - 1) * Convert.ToInt32(Maxdisplay) 'หน้าที่ต้องการ
+                StartRows = (displayPage - 1) * Maxdisplay 'หน้าที่ต้องการ
             End If
             ' On the last page the loop stops at the final row, so with 1201 rows page 3 runs from
             ' row 1000 to row 1200.
             If displayPage = Pages Then 'หน้าสุดท้าย
-                EndRows = Convert.ToInt32(TotalRows) - 1
+                EndRows = TotalRows - 1
             Else
-                EndRows = StartRows + (Convert.ToInt32(Maxdisplay) - 1)
+                EndRows = StartRows + (Maxdisplay - 1)
             End If
             For i As Integer = StartRows To EndRows
                 ' k alternates the row1 and row0 classes for striped rows.
